@@ -414,6 +414,7 @@ Partial Class Insurance_InsDashBoard
     Protected Sub btnNext_ServerClick(sender As Object, e As EventArgs)
         Dim objBLL As New InsuranceBLL
         Dim dtUserDash As DataTable = objBLL.GetGroupCodeForUser(Session("UserCode"), Session("HoCode"))
+        nDashPgCount = hidCurpage.Value
         nDashPgCount = nDashPgCount + 1
         hidCurpage.Value = nDashPgCount
 
@@ -436,6 +437,24 @@ Partial Class Insurance_InsDashBoard
                 DrawDashboard(dtUserDash.Rows(0)("GRP_KEY"), "IN", nDashPgCount)
             End If
         End If
+    End Sub
+
+    Private Const DashboardPageSize As Integer = 4
+
+    ''' <summary>
+    ''' Shows one page of the group's widgets: keeps the page number in hidCurpage and hands the
+    ''' comma-separated widget list of that page to the page script.
+    ''' </summary>
+    Private Sub DrawDashboard(ByVal grpKey As String, ByVal typ As String, ByVal pageNo As Integer)
+        Dim dt As DataTable = New InsuranceBLL().GetDashboardSettings(grpKey, typ)
+        Dim pageCount As Integer = Math.Max(1, CInt(Math.Ceiling(dt.Rows.Count / DashboardPageSize)))
+        pageNo = Math.Min(Math.Max(pageNo, 1), pageCount)
+        Dim sArray As String = ""
+        For ndash As Integer = (pageNo - 1) * DashboardPageSize To Math.Min(pageNo * DashboardPageSize, dt.Rows.Count) - 1
+            sArray = sArray & dt.Rows(ndash)("DBC_UNIQUEID") & ","
+        Next
+        hidCurpage.Value = pageNo
+        RunScript("showDashboard('" & sArray & "');")
     End Sub
     <WebMethod()>
     Public Shared Function DrawDashboardNew(ByVal paramData As Dictionary(Of String, String)) As String

@@ -62,7 +62,7 @@ Partial Public Class Insurance_InsDashBoard
     <WebMethod()> Public Shared Function LoadReimbursment(ByVal paramData As Dictionary(Of String, String)) As String
         Dim DT As New DataTable
         Dim db As New GenFunction
-        Dim InsBLL As New Cylaza.Mediware.CAS.Domain.InsuranceBLL
+        Dim InsBLL As New Cylaza.Sysatro.CAS.Domain.InsuranceBLL
         Dim Reimbursment_Request_Det As New DataTable
         Dim Track1 As New DataTable
         Dim Track2 As New DataTable
@@ -175,7 +175,7 @@ Partial Public Class Insurance_InsDashBoard
     <WebMethod()> Public Shared Function LoadProcedureChart(ByVal paramData As Dictionary(Of String, String)) As String
         Dim DT As New DataTable
         Dim db As New GenFunction
-        Dim InsBLL As New Cylaza.Mediware.CAS.Domain.InsuranceBLL
+        Dim InsBLL As New Cylaza.Sysatro.CAS.Domain.InsuranceBLL
         Dim Reimbursment_Request_Det As New DataTable
         Dim Track1 As New DataTable
         Dim Track2 As New DataTable
@@ -337,7 +337,7 @@ Partial Public Class Insurance_InsDashBoard
     <WebMethod()> Public Shared Function LoadSurgeryChart(ByVal paramData As Dictionary(Of String, String)) As String
         Dim DT As New DataTable
         Dim db As New GenFunction
-        Dim InsBLL As New Cylaza.Mediware.CAS.Domain.InsuranceBLL
+        Dim InsBLL As New Cylaza.Sysatro.CAS.Domain.InsuranceBLL
         Dim Surgery_Req_Pend_Det As New DataTable
         Dim Surgery_Req_All_Det As New DataTable
         Dim Surgery_Req_Payment_Det As New DataTable
