@@ -89,7 +89,6 @@ Partial Class Insurance_InsDashBoard
             If Not IsNothing(intNewresubValue) Then
                 If intNewresubValue > 0 Then
                     sbXML.Append("<set color='BEF781' name='Resubmission Hold Bills'  value='" & CStr(intNewresubValue) & "' toolText='Resubmission Hold Bills' showName='0' plotSpacePercent='10' link='j-LoadingReSubmittedHoldedData-HoldR' />")
-                    sbXML.Append("</graph>")
                 Else
                     sbXML.Append("<set color='BEF781' name='Resubmission Hold Bills'  value='" & CStr(intNewresubValue) & "' toolText='Resubmission Hold Bills' showName='0'  plotSpacePercent='10'/>") 'No link On if no data 
                 End If
