@@ -49,4 +49,12 @@ Public Module TestDb
         field.SetValue(Nothing, testConfig)
     End Sub
 
+    ''' <summary>
+    ''' The value of the chart's set with that name; Nothing when there is none.
+    ''' </summary>
+    Public Function SetValue(ByVal xml As String, ByVal name As String) As String
+        Dim found = Text.RegularExpressions.Regex.Match(xml, "<set [^>]*name='" & name & "'[^>]*value='([^']*)'")
+        Return If(found.Success, found.Groups(1).Value, Nothing)
+    End Function
+
 End Module
