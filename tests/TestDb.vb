@@ -38,6 +38,8 @@ Public Module TestDb
         ' alone; the tests' own config system (Tests.dll.config) is put back once System.Web is up.
         Dim field = GetType(ConfigurationManager).GetField("configSystem", Reflection.BindingFlags.Static Or Reflection.BindingFlags.NonPublic)
         Static testConfig As Object = field.GetValue(Nothing)
+        AppDomain.CurrentDomain.SetData(".appVPath", "/")
+        AppDomain.CurrentDomain.SetData(".appPath", AppDomain.CurrentDomain.BaseDirectory)
         Dim context As New HttpContext(New Hosting.SimpleWorkerRequest("InsDashBoard.aspx", query, New StringWriter()))
         Dim session As New SessionState.HttpSessionStateContainer("test", New SessionState.SessionStateItemCollection(), New HttpStaticObjectsCollection(), 20, True, HttpCookieMode.UseCookies, SessionState.SessionStateMode.InProc, False)
         SessionState.SessionStateUtility.AddHttpSessionStateToContext(context, session)
