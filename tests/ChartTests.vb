@@ -7,14 +7,11 @@
     End Sub
 
     ''' <summary>
-    ''' The paramData the page script sends for December 2026.
+    ''' The paramData the page script sends for December 2026; the pairs given replace its values.
     ''' </summary>
     Private Function December(ByVal ParamArray pairs() As String) As Dictionary(Of String, String)
-        Dim result = Params("fromDate", "01/12/2026", "toDate", "31/12/2026", "Company", "", "TpaCode", "", "type", "Remittance", "rejtype", "Initial", "module", "", "customer", "", "denial", "", "clinic", "", "amounttype", "")
-        For i As Integer = 0 To pairs.Length - 1 Step 2
-            result(pairs(i)) = pairs(i + 1)
-        Next
-        Return result
+        Dim defaults() As String = {"fromDate", "01/12/2026", "toDate", "31/12/2026", "Company", "", "TpaCode", "", "type", "Remittance", "rejtype", "Initial", "module", "", "customer", "", "denial", "", "clinic", "", "amounttype", ""}
+        Return Params(defaults.Concat(pairs).ToArray())
     End Function
 
     Private Sub Requests(ByVal requestType As String, ByVal ParamArray dateAndStatus() As String)
