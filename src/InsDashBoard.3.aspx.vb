@@ -176,10 +176,9 @@ Partial Class Insurance_InsDashBoard
                         sbXML.Append("<set color='990033' name='Submitted Amount'  value='" & fileamt & "' toolText='Submitted Amount' showName='0' link='j-LoadingRAFiles-RAFiles'/>")
                     Else
                         sbXML.Append("<set color='990033' name='Submitted Amount'  value='" & tamt & "' toolText='Submitted Amount' showName='0' />") 'No link On if no data 
-                        sbXML.Append("</graph>")
                     End If
                 End If
-
+                sbXML.Append("</graph>")
             End If
             ' With no rows at all, both bars are written as zero without links, and the graph is
             ' closed here.
@@ -272,8 +271,8 @@ Partial Class Insurance_InsDashBoard
                     receipt = dtGetFilesDetails.Compute("SUM(REC_COUNT)", "FSTATUS='1'")
                     If receipt > 0 Then
                         sbXML.Append("<set color='FFDC00' name='No Of Claims'  value='" & receipt & "' toolText='No Of Claims' showName='0' link='j-LoadingRFiles-RFiles'/>")
-                        sbXML.Append("</graph>")
                     End If
+                    sbXML.Append("</graph>")
                 Else
                     sbXML.Append("<set color='990033' name='No Of Claims'  value='" & recount & "' toolText='No Of Claims' showName='0' />") 'No link On if no data
                     sbXML.Append("</graph>")

@@ -159,7 +159,6 @@ Partial Class Insurance_InsDashBoard
 
                     If ExterQuerySubmiRows.Count > 0 Then
                         sb.Append("<set color='background: #CCC !important' name='Ext.QuerySubmitted'   value='" & ExterQuerySubmiRows.Count() & "' toolText='External Query Submitted' showName='0' link='j-LoadingPreaproval9-ExterQuerySubmittedPrDashBoard' />")
-                        sb.Append("</graph>")
                     Else
 
                         sb.Append("<set color='background: #CCC !important' name='Ext.QuerySubmitted' value='" & ExterQuerySubmiRows.Count() & "'  toolText='External Query Submitted' showName='0' />")
@@ -266,8 +265,8 @@ Partial Class Insurance_InsDashBoard
                     countNowBill = dtPR.Compute("SUM(REC_COUNT)", "FSTATUS<>'1'")
                     If countNowBill > 0 Then
                         sb.Append("<set color='990033' name='No Of Claims'  value='" & countNowBill & "' toolText='No Of Claims' showName='0' link='j-LoadingFilesDataResub-Files' />")
-                        sb.Append("</graph>")
                     End If
+                    sb.Append("</graph>")
                 Else
                     sb.Append("<set color='990033' name='No Of Claims'  value='" & BillCounttNow & "' toolText='No Of Claims' showName='0' />")
                     sb.Append("</graph>")
@@ -457,12 +456,8 @@ Partial Class Insurance_InsDashBoard
 
                 If rreRowsPart.Count > 0 Then
                     sb.Append("<set color='#BEF781' name='partially paid'  value='" & rreRowsPart.Count() & "' toolText='partially paid' showName='0' />")
-
-                    sb.Append("</graph>")
                 Else
                     sb.Append("<set color='#BEF781' name='partially paid'  value='" & rreRowsPart.Count() & "' toolText='partially paid' showName='0' />")
-
-                    sb.Append("</graph>")
                 End If
             Else
                 sb.Append("<set color='#BEF781' name='partially paid'  value='" & rreRowsPart.Count() & "' toolText='partially paid' showName='0' />")

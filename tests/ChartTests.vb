@@ -45,19 +45,22 @@
     End Sub
 
     <Test> Public Sub PreapprovalChartCountsEachStatus()
-        Requests("PRE", "2026-12-02", "N", "2026-12-03", "A", "2026-12-04", "R", "2026-12-05", "R")
+        Requests("PRE", "2026-12-02", "N", "2026-12-03", "A", "2026-12-04", "R", "2026-12-05", "R", "2026-12-06", "W")
 
         Dim xml As String = Insurance_InsDashBoard.LoadPreapprovalChart(December())
 
-        Assert.That({SetValue(xml, "Pending"), SetValue(xml, "Approved"), SetValue(xml, "Rejected")}, [Is].EqualTo({"1", "1", "2"}))
+        Assert.That({SetValue(xml, "Pending"), SetValue(xml, "Approved"), SetValue(xml, "Rejected"), SetValue(xml, "Ext.QuerySubmitted")}, [Is].EqualTo({"1", "1", "2", "1"}))
     End Sub
 
     <Test> Public Sub FilesChartSumsFirstSubmissionFiles()
-        Exec("INSERT INTO eclaim_file (file_name, upload_date, net_amt, rec_count, fstatus) VALUES ('F1', '2026-12-02', 100.5, 3, '0'), ('F2', '2026-12-03', 20, 2, '0'), ('F3', '2026-12-04', 50, 1, '1')")
+        Exec("INSERT INTO eclaim_file (file_name, upload_date, net_amt, rec_count, fstatus) VALUES ('F1', '2026-12-02', 100.5, 3, '0'), ('F2', '2026-12-03', 20, 2, '0'), ('F3', '2026-12-04', 50, 1, '1'), ('F4', '2026-11-04', 10, 0, '0')")
 
         Dim xml As String = Insurance_InsDashBoard.LoadFilesChart(December())
 
         Assert.That({SetValue(xml, "No Of Files"), SetValue(xml, " Amount"), SetValue(xml, "No Of Claims")}, [Is].EqualTo({"2", "120.50", "5"}))
+        ' A file with no claims: the chart is still closed.
+        xml = Insurance_InsDashBoard.LoadFilesChart(December("fromDate", "01/11/2026", "toDate", "30/11/2026"))
+        Assert.That(SetValue(xml, "No Of Files"), [Is].EqualTo("1"))
     End Sub
 
     <Test> Public Sub RejectedChartJudgesEachBillAcrossItsLines()
@@ -86,11 +89,14 @@
     End Sub
 
     <Test> Public Sub ResubFilesChartSumsResubmissionFiles()
-        Exec("INSERT INTO eclaim_file (file_name, upload_date, net_amt, rec_count, fstatus) VALUES ('F1', '2026-12-02', 100.5, 3, '0'), ('F2', '2026-12-03', 200, 2, '1'), ('F3', '2026-12-04', 50, 1, '1')")
+        Exec("INSERT INTO eclaim_file (file_name, upload_date, net_amt, rec_count, fstatus) VALUES ('F1', '2026-12-02', 100.5, 3, '0'), ('F2', '2026-12-03', 200, 2, '1'), ('F3', '2026-12-04', 50, 1, '1'), ('F4', '2026-11-04', 10, 0, '1')")
 
         Dim xml As String = Insurance_InsDashBoard.LoadResubFilesChart(December())
 
         Assert.That({SetValue(xml, "Total Files"), SetValue(xml, "ReSubmitted Amount"), SetValue(xml, "No Of Claims")}, [Is].EqualTo({"2", "250.00", "3"}))
+        ' A file with no claims: the chart is still closed.
+        xml = Insurance_InsDashBoard.LoadResubFilesChart(December("fromDate", "01/11/2026", "toDate", "30/11/2026"))
+        Assert.That(SetValue(xml, "Total Files"), [Is].EqualTo("1"))
     End Sub
 
     <Test> Public Sub EMRRejectionChartSumsTheDoctorsRemittanceDenials()

@@ -52,11 +52,12 @@ Public Module TestDb
     End Sub
 
     ''' <summary>
-    ''' The value of the chart's set with that name; Nothing when there is none.
+    ''' The value of the chart's set with that name; Nothing when there is none. Throws when the
+    ''' chart is not one well-formed graph element.
     ''' </summary>
     Public Function SetValue(ByVal xml As String, ByVal name As String) As String
-        Dim found = Text.RegularExpressions.Regex.Match(xml, "<set [^>]*name='" & name & "'[^>]*value='([^']*)'")
-        Return If(found.Success, found.Groups(1).Value, Nothing)
+        Dim found = XElement.Parse(xml).Elements("set").FirstOrDefault(Function(s) CStr(s.Attribute("name")) = name)
+        Return If(found Is Nothing, Nothing, CStr(found.Attribute("value")))
     End Function
 
 End Module
