@@ -116,8 +116,9 @@ Partial Public Class Insurance_InsDashBoard
 
                 Dim CumSum = query
                 ' The comparison is late-bound, since query is typed Object. Only a positive total
-                ' gets a link attribute, so a zero bar is drawn but cannot be clicked through.
-                If query > 0 Then
+                ' gets a link attribute, so a zero bar is drawn but cannot be clicked through. A sum
+                ' over no rows is DBNull and also gives the zero bar.
+                If Not IsDBNull(query) AndAlso query > 0 Then
                     strXML.Append("<set color='008ee4' name='Request'   value='" & query & "' toolText='Request' showName='0' link='j-yourfun1-requestDashBoard' />")
                 Else
                     strXML.Append("<set color='008ee4' name='Request'   value='0' toolText='Request' showName='0'   />")
@@ -129,7 +130,7 @@ Partial Public Class Insurance_InsDashBoard
             Dim query1 As Object = Reimbursment_Request_Det.Compute("sum(chk)", "")
 
             If Not IsNothing(query1) Then
-                If query1 > 0 Then
+                If Not IsDBNull(query1) AndAlso query1 > 0 Then
                     strXML.Append("<set color='FFD700' name='Process'  value='" & query1 & "' toolText='Process' showName='0' link='j-yourfun2-checkDashBoard'/>")
                 Else
                     strXML.Append("<set color='FFD700' name='Process'  value='0' toolText='Process' showName='0'/>")
@@ -139,7 +140,7 @@ Partial Public Class Insurance_InsDashBoard
             Dim query2 As Object = Reimbursment_Request_Det.Compute("sum(Ack)", "")
 
             If Not IsNothing(query2) Then
-                If query2 > 0 Then
+                If Not IsDBNull(query2) AndAlso query2 > 0 Then
                     strXML.Append("<set color='#BEF781' name='Acknowledge'  value='" & query2 & "' toolText='Acknowledge' showName='0'  link='j-yourfun3-AcknowledgeDashBoard' />")
                 Else
                     strXML.Append("<set color='#BEF781' name='Acknowledge'  value='0' toolText='Acknowledge' showName='0'   />")
@@ -148,7 +149,7 @@ Partial Public Class Insurance_InsDashBoard
 
             Dim query3 As Object = Reimbursment_Request_Det.Compute("sum(Ret)", "")
             If Not IsNothing(query3) Then
-                If query3 > 0 Then
+                If Not IsDBNull(query3) AndAlso query3 > 0 Then
                     strXML.Append("<set color='33CC33' name='Return'  value='" & query3 & "' toolText='Return' showName='0'  link='j-yourfun4-returnDashBoard' />")
                 Else
                     strXML.Append("<set color='33CC33' name='Return'  value='0' toolText='Return' showName='0'  />")

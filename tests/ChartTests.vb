@@ -26,6 +26,9 @@
         Dim xml As String = Insurance_InsDashBoard.LoadReimbursment(December())
 
         Assert.That({SetValue(xml, "Request"), SetValue(xml, "Process"), SetValue(xml, "Acknowledge"), SetValue(xml, "Return")}, [Is].EqualTo({"1", "1", "1", "0"}))
+        ' A range with no rows sums to a database null: zero bars.
+        xml = Insurance_InsDashBoard.LoadReimbursment(December("fromDate", "01/10/2026", "toDate", "31/10/2026"))
+        Assert.That({SetValue(xml, "Request"), SetValue(xml, "Return")}, [Is].EqualTo({"0", "0"}))
     End Sub
 
     <Test> Public Sub ProcedureChartCountsPendingSentCompleted()
