@@ -459,7 +459,7 @@ Partial Class Insurance_InsDashBoard
     <WebMethod()>
     Public Shared Function DrawDashboardNew(ByVal paramData As Dictionary(Of String, String)) As String
         Dim objGenFun As New GenFunction
-        Dim dt As DataTable
+        Dim dt As New DataTable
         objGenFun.CheckSession()
         Dim dtUserDash As DataTable = New InsuranceBLL().GetGroupCodeForUser(System.Web.HttpContext.Current.Session("UserCode"), System.Web.HttpContext.Current.Session("HoCode"))
 

@@ -35,6 +35,9 @@
 
     <Test> Public Sub DrawDashboardNewListsTheSignedInUsersGroupWidgets()
         Assert.That(Insurance_InsDashBoard.DrawDashboardNew(Params()), [Is].EqualTo("InsProcedureStatus,InsReimbursmentStatus,InsSurgeryStatus,ExpDoctorDetails,ExpHospitalDetails,"))
+        ' A user in no group has no widgets.
+        Request("", "nobody")
+        Assert.That(Insurance_InsDashBoard.DrawDashboardNew(Params()), [Is].Empty)
     End Sub
 
     <Test> Public Sub NextThenPrevMovesThePageForwardAndBack()
