@@ -249,7 +249,7 @@ Partial Class Insurance_InsDashBoard
                 End If
             End If
             dictionary1.Add("Table", sb.ToString())
-            dictionary1.Add("RowsCount", RowSl - 1)
+            dictionary1.Add("RowsCount", dtClaimCount.Rows.Count)
 
         Catch ex As Exception
             objGenFun.AddToLogFile("Method : " & System.Reflection.MethodBase.GetCurrentMethod.Name & " , Exception: " & ex.Message & " Exception Path : " & HttpContext.Current.Request.RawUrl, ex, "", "")
@@ -333,7 +333,7 @@ Partial Class Insurance_InsDashBoard
         End If
         dictionary1 = New Dictionary(Of String, String)
         dictionary1.Add("Table", sb.ToString())
-        dictionary1.Add("RowsCount", RowSl - 1)
+        dictionary1.Add("RowsCount", dt.Rows.Count)
         LoadExpiryDoctor = dictionary1
     End Function
     <WebMethod()>
@@ -404,7 +404,7 @@ Partial Class Insurance_InsDashBoard
         End If
         dictionary1 = New Dictionary(Of String, String)
         dictionary1.Add("Table", sb.ToString())
-        dictionary1.Add("RowsCount", RowSl - 1)
+        dictionary1.Add("RowsCount", dt.Rows.Count)
         LoadExpiryHospital = dictionary1
     End Function
     Function setalert(ByVal msg As String) As Boolean
