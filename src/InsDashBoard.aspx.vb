@@ -309,11 +309,10 @@ Partial Public Class Insurance_InsDashBoard
             Dim res_querySub = Reimbursment_Request_Det.Select("INC_CLOSE='W'")
             If Not IsNothing(res_querySub) Then
                 If res_querySub.Count > 0 Then
-                    ' The colour attribute holds a CSS-style string instead of a hex value like
-                    ' the other bars. The chart script receives it exactly as written here.
-                    strXML.Append("<set color='background: #CCC !important' name='Ext.QuerySubmitted'  value='" & res_querySub.Count & "' toolText='External Query Submitted' showName='0'  link='j-yourfunctionname8-ExterQuerySubDashBoard' />")
+                    ' The colour attribute is a hex value like those of the other bars.
+                    strXML.Append("<set color='CCCCCC' name='Ext.QuerySubmitted'  value='" & res_querySub.Count & "' toolText='External Query Submitted' showName='0'  link='j-yourfunctionname8-ExterQuerySubDashBoard' />")
                 Else
-                    strXML.Append("<set color='background: #CCC !important' name='Ext.QuerySubmitted'  value='0' toolText='External Query Submitted' showName='0'   />")
+                    strXML.Append("<set color='CCCCCC' name='Ext.QuerySubmitted'  value='0' toolText='External Query Submitted' showName='0'   />")
                 End If
             End If
 
@@ -462,10 +461,10 @@ Partial Public Class Insurance_InsDashBoard
                 If res_surg_ExtQuery_Submit.Count > 0 Then
                     ' The line is split with a continuation, but the attributes form one string.
                     ' The link is appended only when the count is positive.
-                    strXML.Append("<set color='background: #CCC !important' name='Ext.QuerySubmitted'  value='" & res_surg_ExtQuery_Submit.Count & "' toolText='External Query Submitted' showName='0'  " & _
+                    strXML.Append("<set color='CCCCCC' name='Ext.QuerySubmitted'  value='" & res_surg_ExtQuery_Submit.Count & "' toolText='External Query Submitted' showName='0'  " & _
                                     " link='j-LoadingSurgeryResub-ExtQuerySubmittedSDashBoard' />")
                 Else
-                    strXML.Append("<set color='background: #CCC !important' name='Ext.QuerySubmitted'  value='" & res_surg_ExtQuery_Submit.Count & "' toolText='External Query Submitted' showName='0' />")
+                    strXML.Append("<set color='CCCCCC' name='Ext.QuerySubmitted'  value='" & res_surg_ExtQuery_Submit.Count & "' toolText='External Query Submitted' showName='0' />")
                 End If
             End If
 

@@ -158,10 +158,10 @@ Partial Class Insurance_InsDashBoard
                 If Not IsNothing(ExterQuerySubmiRows) Then
 
                     If ExterQuerySubmiRows.Count > 0 Then
-                        sb.Append("<set color='background: #CCC !important' name='Ext.QuerySubmitted'   value='" & ExterQuerySubmiRows.Count() & "' toolText='External Query Submitted' showName='0' link='j-LoadingPreaproval9-ExterQuerySubmittedPrDashBoard' />")
+                        sb.Append("<set color='CCCCCC' name='Ext.QuerySubmitted'   value='" & ExterQuerySubmiRows.Count() & "' toolText='External Query Submitted' showName='0' link='j-LoadingPreaproval9-ExterQuerySubmittedPrDashBoard' />")
                     Else
 
-                        sb.Append("<set color='background: #CCC !important' name='Ext.QuerySubmitted' value='" & ExterQuerySubmiRows.Count() & "'  toolText='External Query Submitted' showName='0' />")
+                        sb.Append("<set color='CCCCCC' name='Ext.QuerySubmitted' value='" & ExterQuerySubmiRows.Count() & "'  toolText='External Query Submitted' showName='0' />")
                     End If
                 End If
                 sb.Append("</graph>")
