@@ -352,7 +352,7 @@ Partial Class Insurance_InsDashBoard
             For i As Integer = 0 To drData.Length - 1
                 ' Every value in drData came from dtNewApp, so this filter matches at least one
                 ' row and CopyToDataTable always has input to copy.
-                dtAmt = dtNewApp.Select("BILLNO=" & "'" & drData(i) & "'").CopyToDataTable
+                dtAmt = dtNewApp.Select("BILLNO=" & "'" & Replace(drData(i), "'", "''") & "'").CopyToDataTable
 
                 'avoid nulls
                 If Not dtAmt Is Nothing Then
