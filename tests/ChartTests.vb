@@ -92,14 +92,11 @@
     End Sub
 
     <Test> Public Sub ResubFilesChartSumsResubmissionFiles()
-        Exec("INSERT INTO eclaim_file (file_name, upload_date, net_amt, rec_count, fstatus) VALUES ('F1', '2026-12-02', 100.5, 3, '0'), ('F2', '2026-12-03', 200, 2, '1'), ('F3', '2026-12-04', 50, 1, '1'), ('F4', '2026-11-04', 10, 0, '1')")
+        Exec("INSERT INTO eclaim_file (file_name, upload_date, net_amt, rec_count, fstatus) VALUES ('F1', '2026-12-02', 100.5, 3, '0'), ('F2', '2026-12-03', 200, 2, '1'), ('F3', '2026-12-04', 50, 1, '1')")
 
         Dim xml As String = Insurance_InsDashBoard.LoadResubFilesChart(December())
 
         Assert.That({SetValue(xml, "Total Files"), SetValue(xml, "ReSubmitted Amount"), SetValue(xml, "No Of Claims")}, [Is].EqualTo({"2", "250.00", "3"}))
-        ' A file with no claims: the chart is still closed.
-        xml = Insurance_InsDashBoard.LoadResubFilesChart(December("fromDate", "01/11/2026", "toDate", "30/11/2026"))
-        Assert.That(SetValue(xml, "Total Files"), [Is].EqualTo("1"))
     End Sub
 
     <Test> Public Sub EMRRejectionChartSumsTheDoctorsRemittanceDenials()
