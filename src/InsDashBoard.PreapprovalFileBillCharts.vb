@@ -22,13 +22,10 @@ Partial Class Insurance_InsDashBoard
     <WebMethod()>
     Public Shared Function LoadPreapprovalChart(ByVal paramData As Dictionary(Of String, String)) As String
 
-        Dim dtPRHeader As New DataTable
-        Dim dtPR, dtpre, dtTriggerdPre As DataTable
+        Dim dtPR As DataTable
         Dim fromDate, toDate As DateTime
         Dim objGenFunction As New GenFunction
         Dim objCorp_BLL As New Cylaza.Sysatro.CAS.Domain.InsuranceBLL
-        dtPre = New DataTable
-        dtTriggerdPre = New DataTable
         dtPR = New DataTable
         Dim sb As New Text.StringBuilder()
         Dim datestr As String
@@ -188,16 +185,7 @@ Partial Class Insurance_InsDashBoard
     ''' </summary>
     <WebMethod()>
     Public Shared Function LoadFilesChart(ByVal paramData As Dictionary(Of String, String)) As String
-        Dim dtPRHeader As New DataTable
-        Dim dtPR, dtFiles, FinalFiles, TriggerORApproved, dtNewApp, dtResub As DataTable
-        Dim dtAmt As New DataTable
-        Dim dtBill As New DataTable
-        Dim dtRej As New DataTable
-        dtFiles = New DataTable
-        FinalFiles = New DataTable
-        TriggerORApproved = New DataTable
-        dtNewApp = New DataTable
-        dtResub = New DataTable
+        Dim dtPR As DataTable
         Dim fromDate, toDate As DateTime
         Dim objGenFunction As New GenFunction
         Dim objCorp_BLL As New Cylaza.Sysatro.CAS.Domain.InsuranceBLL
@@ -292,14 +280,11 @@ Partial Class Insurance_InsDashBoard
     ''' </summary>
     <WebMethod()>
     Public Shared Function LoadRejectedChart(ByVal paramData As Dictionary(Of String, String)) As String
-        Dim dtPRHeader As New DataTable
-        Dim dtPR, dtFiles, FinalRejB, TriggerORApproved, dtNewApp, dtAmt, dtRej As DataTable
+        Dim dtFiles, FinalRejB, dtNewApp, dtAmt, dtRej As DataTable
         Dim fromDate, toDate As DateTime
         Dim objGenFunction As New GenFunction
         Dim objCorp_BLL As New Cylaza.Sysatro.CAS.Domain.InsuranceBLL
-        dtPR = New DataTable
         dtFiles = New DataTable
-        TriggerORApproved = New DataTable
         dtNewApp = New DataTable
         dtAmt = New DataTable
         dtRej = New DataTable
@@ -307,12 +292,8 @@ Partial Class Insurance_InsDashBoard
         Dim datestr As String
         Dim FromDateStr As String = ""
         FromDateStr = paramData.Item("fromDate")
-        Dim RejArr As ArrayList
-        Dim header As ListItem
         Dim fromToDateStr As String = ""
         fromToDateStr = paramData.Item("toDate")
-        RejArr = New ArrayList
-        header = New ListItem
         FinalRejB = New DataTable
         ' Holds one row per distinct bill, pairing the bill number with its computed status text.
         ' The Select filters further down count these rows by exact status string.
@@ -365,7 +346,6 @@ Partial Class Insurance_InsDashBoard
                         ' assign them when at least one row matches.
                         iRejcount = 0
                         iALLRejCount = 0
-                        Dim bc As Integer = dtAmt.Select("REJ=0").Count()
                         ' iRejcount ends up as the number of this bill's rows with REJ equal to 0,
                         ' or stays 0 when there are none.
                         If dtAmt.Select("REJ=0").Count() > 0 Then

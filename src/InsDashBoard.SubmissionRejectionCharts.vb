@@ -30,12 +30,9 @@ Partial Class Insurance_InsDashBoard
     ''' </summary>
     <WebMethod()> _
     Public Shared Function LoadSubmissionRsbmissionChart(ByVal paramData As Dictionary(Of String, String)) As String
-        Dim dt As New DataTable()
         Dim genFun As New GenFunction()
         Dim objInsBll As New InsuranceBLL
         Dim dtFromDate, dtToDate As DateTime
-        Dim dtEClimSubmission As New DataTable
-        Dim dtEClimReSubmission As New DataTable
         Dim dtEClimHoldSubmission As New DataTable
         Dim dtEClimHoldReSubmission As New DataTable
         Dim sbXML As New StringBuilder
@@ -111,12 +108,9 @@ Partial Class Insurance_InsDashBoard
     ''' </summary>
     <WebMethod()> _
     Public Shared Function LoadReSubmissionBillsChart(ByVal paramData As Dictionary(Of String, String)) As String
-        Dim dt As New DataTable()
-        Dim eClaimRemittanceBLL As New EClaimRemittanceBLL()
         Dim genFun As New GenFunction()
         Dim objInsBll As New InsuranceBLL
         Dim dtFromDate, dtToDate As DateTime
-        Dim dtEClimSubmission As New DataTable
         Dim dtEClimReSubmission As New DataTable
         Dim sbXML As New StringBuilder
         Dim fromDate As String = paramData("fromDate")
@@ -199,15 +193,6 @@ Partial Class Insurance_InsDashBoard
     ''' </summary>
     <WebMethod()> _
     Public Shared Function LoadResubFilesChart(ByVal paramData As Dictionary(Of String, String)) As String
-        Dim dt As New DataTable()
-        Dim dtNotSubmitClaimCount As New DataTable
-        Dim dtTotalClaimAmount As New DataTable
-        Dim dtNotSubmittedNetAmt As New DataTable
-        Dim dtOutpatientAmount As New DataTable
-        Dim dtAdorpatient As New DataTable
-        Dim dtOutAdorpatient As New DataTable
-        Dim dtremittanceList As New DataTable
-        Dim dtTotClaimAmt As New DataTable
         Dim genFun As New GenFunction()
         Dim objInsBll As New InsuranceBLL()
         Dim dtGetFilesDetails As New DataTable()
@@ -296,12 +281,8 @@ Partial Class Insurance_InsDashBoard
     ''' </summary>
     <WebMethod()> _
     Public Shared Function LoadEMRRejectionDetailsChart(ByVal paramData As Dictionary(Of String, String)) As String
-        Dim dt As New DataTable()
         Dim genFun As New GenFunction()
         Dim objInsBll As New InsuranceBLL()
-        Dim dtFilesDetails As New DataTable()
-        Dim dtGetFilesDetails As New DataTable()
-        Dim dtEMRracjectiondetails As New DataTable()
         Dim dtEMRAcceptdetails As New DataTable()
         Dim dtFromDate, dtToDate As DateTime
         Dim sbXML As New StringBuilder

@@ -18,19 +18,14 @@ Partial Class Insurance_InsDashBoard
 
     <WebMethod()>
     Public Shared Function LoadRejectionTrendDetailsChart(ByVal paramData As Dictionary(Of String, String)) As String
-        Dim myDt As New DataTable
         Dim dtFromIni As DataTable
         Dim objGenFun As New GenFunction
         Dim objBLL As New Cylaza.Sysatro.CAS.Domain.InsuranceBLL
         Dim sb As New StringBuilder()
         Dim ndate As DateTime
         Dim Todate As DateTime
-        Dim ToDateIni As DateTime
 
-        myDt = New DataTable
         dtFromIni = New DataTable
-        Dim dtFlgTo = New DataTable
-        Dim dtDateTo = New DataTable
 
         Dim sFromDate As String = paramData("fromDate")
         Dim sToDate As String = paramData("toDate")
@@ -146,9 +141,6 @@ Partial Class Insurance_InsDashBoard
     Public Shared Function LoadNonRecoverableClaimSummery(ByVal paramData As Dictionary(Of String, String)) As Dictionary(Of String, String)
         Dim dtClaimCount As New DataTable
         Dim sb As StringBuilder = New StringBuilder()
-        Dim sb1 As StringBuilder = New StringBuilder()
-        Dim sb2 As StringBuilder = New StringBuilder()
-        Dim sb3 As StringBuilder = New StringBuilder()
         Dim objGenFun As New GenFunction()
         Dim objBLL As New InsuranceBLL
         Dim fromDate As DateTime
@@ -468,9 +460,6 @@ Partial Class Insurance_InsDashBoard
                 dt = New InsuranceBLL().GetDashboardSettings(dtUserDash.Rows(0)("GRP_KEY"), "IN")
             End If
         End If
-        Dim sHTML = ""
-        Dim sb As New System.Text.StringBuilder
-        Dim sContentID As String = ""
         Dim sArray As String = ""
         For ndash As Integer = 0 To dt.Rows.Count - 1
             Select Case dt.Rows(ndash)("DBC_UNIQUEID")

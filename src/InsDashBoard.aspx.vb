@@ -60,13 +60,9 @@ Partial Public Class Insurance_InsDashBoard
     ''' Each bar is the sum of one column over every row returned for the range.
     ''' </summary>
     <WebMethod()> Public Shared Function LoadReimbursment(ByVal paramData As Dictionary(Of String, String)) As String
-        Dim DT As New DataTable
         Dim db As New GenFunction
         Dim InsBLL As New Cylaza.Sysatro.CAS.Domain.InsuranceBLL
         Dim Reimbursment_Request_Det As New DataTable
-        Dim Track1 As New DataTable
-        Dim Track2 As New DataTable
-        Dim Track3 As New DataTable
 
         Dim FromDate As Date
         Dim ToDate As Date
@@ -77,10 +73,6 @@ Partial Public Class Insurance_InsDashBoard
         Dim fromDateStr As String = paramData("fromDate")
         Dim toDateStr As String = paramData("toDate")
 
-        'Newly Added
-        Dim Reimbursment_Query As New DataTable
-        Dim DT_Reimbursment_Replied As New DataTable
-        Dim DT_Reimbursment_Pending As New DataTable
         Try
 
             ' A blank date becomes today's date, written in the same dd/MM/yyyy pattern that
@@ -114,7 +106,6 @@ Partial Public Class Insurance_InsDashBoard
 
             If Not IsNothing(query) Then
 
-                Dim CumSum = query
                 ' The comparison is late-bound, since query is typed Object. Only a positive total
                 ' gets a link attribute, so a zero bar is drawn but cannot be clicked through. A sum
                 ' over no rows is DBNull and also gives the zero bar.
@@ -174,13 +165,9 @@ Partial Public Class Insurance_InsDashBoard
     ''' code, taken from one of three tables fetched with different filter arguments.
     ''' </summary>
     <WebMethod()> Public Shared Function LoadProcedureChart(ByVal paramData As Dictionary(Of String, String)) As String
-        Dim DT As New DataTable
         Dim db As New GenFunction
         Dim InsBLL As New Cylaza.Sysatro.CAS.Domain.InsuranceBLL
         Dim Reimbursment_Request_Det As New DataTable
-        Dim Track1 As New DataTable
-        Dim Track2 As New DataTable
-        Dim Track3 As New DataTable
 
         Dim FromDate As Date
         Dim ToDate As Date
@@ -189,9 +176,6 @@ Partial Public Class Insurance_InsDashBoard
         Dim fromDateStr As String = paramData("fromDate")
         Dim toDateStr As String = paramData("toDate")
 
-        'Newly Added
-
-        Dim Reimbursment_Query As New DataTable
         Dim DT_Reimbursment_Replied As New DataTable
         Dim DT_Reimbursment_Pending As New DataTable
         Try
@@ -227,7 +211,6 @@ Partial Public Class Insurance_InsDashBoard
             ' an unlinked bar with value 0.
             Dim res = DT_Reimbursment_Replied.Select("INC_CLOSE='N'")
             If Not IsNothing(res) Then
-                Dim Query_Count = res.Count
 
                 If res.Count > 0 Then
                     strXML.Append("<set color='008ee4' name='Pending'   value='" & res.Count & "' toolText='Pending' showName='0' link='j-yourfunctionname3-pendingpDashBoard' />")
@@ -335,14 +318,10 @@ Partial Public Class Insurance_InsDashBoard
     ''' in each call.
     ''' </summary>
     <WebMethod()> Public Shared Function LoadSurgeryChart(ByVal paramData As Dictionary(Of String, String)) As String
-        Dim DT As New DataTable
         Dim db As New GenFunction
         Dim InsBLL As New Cylaza.Sysatro.CAS.Domain.InsuranceBLL
         Dim Surgery_Req_Pend_Det As New DataTable
         Dim Surgery_Req_All_Det As New DataTable
-        Dim Surgery_Req_Payment_Det As New DataTable
-        Dim Surgery_Req_History_Det As New DataTable
-        Dim Reimbursment_Request_Det As New DataTable
         Dim FromDate As Date
         Dim ToDate As Date
         Dim strXML As New StringBuilder

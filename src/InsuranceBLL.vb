@@ -200,10 +200,4 @@ Namespace Cylaza.Sysatro.CAS.Domain
 
     End Class
 
-    ''' <summary>
-    ''' Created by LoadReSubmissionBillsChart, which calls none of its members.
-    ''' </summary>
-    Public Class EClaimRemittanceBLL
-    End Class
-
 End Namespace
