@@ -28,7 +28,6 @@ Partial Class Insurance_InsDashBoard
         Dim objCorp_BLL As New Cylaza.Sysatro.CAS.Domain.InsuranceBLL
         dtPR = New DataTable
         Dim sb As New Text.StringBuilder()
-        Dim datestr As String
         Dim FromDateStr As String = ""
         ' Item throws when the key is absent, and this line runs before the Try, so a missing
         ' "fromDate" or "toDate" key is not logged and the exception reaches the web method
@@ -175,8 +174,7 @@ Partial Class Insurance_InsDashBoard
             ' URL, and execution then falls through to return the partial sb contents.
             objGenFunction.AddToLogFile("Method : " & System.Reflection.MethodInfo.GetCurrentMethod().Name & " , Exception: " & ex.Message & " Exception Path : " & HttpContext.Current.Request.RawUrl, ex, "", "")
         End Try
-        datestr = sb.ToString()
-        Return datestr
+        Return sb.ToString()
     End Function
 
     ''' <summary>
@@ -191,7 +189,6 @@ Partial Class Insurance_InsDashBoard
         Dim objCorp_BLL As New Cylaza.Sysatro.CAS.Domain.InsuranceBLL
         dtPR = New DataTable
         Dim sb As New Text.StringBuilder()
-        Dim datestr As String
         Dim FromDateStr As String = ""
         FromDateStr = paramData.Item("fromDate")
 
@@ -270,8 +267,7 @@ Partial Class Insurance_InsDashBoard
         Catch ex As Exception
             objGenFunction.AddToLogFile("Method : " & System.Reflection.MethodInfo.GetCurrentMethod().Name & " , Exception: " & ex.Message & " Exception Path : " & HttpContext.Current.Request.RawUrl, ex, "", "")
         End Try
-        datestr = sb.ToString()
-        Return datestr
+        Return sb.ToString()
     End Function
 
     ''' <summary>
@@ -289,7 +285,6 @@ Partial Class Insurance_InsDashBoard
         dtAmt = New DataTable
         dtRej = New DataTable
         Dim sb As New Text.StringBuilder()
-        Dim datestr As String
         Dim FromDateStr As String = ""
         FromDateStr = paramData.Item("fromDate")
         Dim fromToDateStr As String = ""
@@ -451,7 +446,6 @@ Partial Class Insurance_InsDashBoard
             objGenFunction.AddToLogFile("Method : " & System.Reflection.MethodInfo.GetCurrentMethod().Name & " , Exception: " & ex.Message & " Exception Path : " & HttpContext.Current.Request.RawUrl, ex, "", "")
         End Try
         ' The XML is returned as a plain string, and the client is left to hand it to the chart.
-        datestr = sb.ToString()
-        Return datestr
+        Return sb.ToString()
     End Function
 End Class

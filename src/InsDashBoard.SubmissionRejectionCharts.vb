@@ -70,9 +70,9 @@ Partial Class Insurance_InsDashBoard
             Dim intValue As Integer = dtEClimHoldSubmission.Rows.Count
             If Not IsNothing(intValue) Then
                 If intValue > 0 Then
-                    sbXML.Append("<set color='FF4500' name='Submission Hold Bills'  value='" & CStr(intValue) & "' toolText='Submission Hold Bills' showName='0' plotSpacePercent='10'  link='j-LoadingSubmittedHoldedData-HoldS' />")
+                    sbXML.Append("<set color='FF4500' name='Submission Hold Bills'  value='" & intValue & "' toolText='Submission Hold Bills' showName='0' plotSpacePercent='10'  link='j-LoadingSubmittedHoldedData-HoldS' />")
                 Else
-                    sbXML.Append("<set color='FF4500' name='Submission Hold Bills'  value='" & CStr(intValue) & "' toolText='Submission Hold Bills' showName='0' plotSpacePercent='10' />") 'No link On if no data 
+                    sbXML.Append("<set color='FF4500' name='Submission Hold Bills'  value='" & intValue & "' toolText='Submission Hold Bills' showName='0' plotSpacePercent='10' />") 'No link On if no data 
                 End If
             End If
 
@@ -85,9 +85,9 @@ Partial Class Insurance_InsDashBoard
             intNewresubValue = dtEClimHoldReSubmission.Rows.Count
             If Not IsNothing(intNewresubValue) Then
                 If intNewresubValue > 0 Then
-                    sbXML.Append("<set color='BEF781' name='Resubmission Hold Bills'  value='" & CStr(intNewresubValue) & "' toolText='Resubmission Hold Bills' showName='0' plotSpacePercent='10' link='j-LoadingReSubmittedHoldedData-HoldR' />")
+                    sbXML.Append("<set color='BEF781' name='Resubmission Hold Bills'  value='" & intNewresubValue & "' toolText='Resubmission Hold Bills' showName='0' plotSpacePercent='10' link='j-LoadingReSubmittedHoldedData-HoldR' />")
                 Else
-                    sbXML.Append("<set color='BEF781' name='Resubmission Hold Bills'  value='" & CStr(intNewresubValue) & "' toolText='Resubmission Hold Bills' showName='0'  plotSpacePercent='10'/>") 'No link On if no data 
+                    sbXML.Append("<set color='BEF781' name='Resubmission Hold Bills'  value='" & intNewresubValue & "' toolText='Resubmission Hold Bills' showName='0'  plotSpacePercent='10'/>") 'No link On if no data 
                 End If
             End If
             ' This closing tag is written whether the resubmission count is zero or not.
@@ -297,7 +297,7 @@ Partial Class Insurance_InsDashBoard
         If IsNothing(System.Web.HttpContext.Current.Request("DoCode")) Then
             drCode = ""
         Else
-            drCode = System.Web.HttpContext.Current.Request("DoCode").ToString()
+            drCode = System.Web.HttpContext.Current.Request("DoCode")
 
 
         End If

@@ -41,7 +41,7 @@ Partial Class Insurance_InsDashBoard
         If IsNothing(HttpContext.Current.Request("DoCode")) Then
             sBusType = ""
         Else
-            sBusType = HttpContext.Current.Request("DoCode").ToString()
+            sBusType = HttpContext.Current.Request("DoCode")
         End If
 
         Try
@@ -119,7 +119,7 @@ Partial Class Insurance_InsDashBoard
                     ElseIf sCatType = "Final" Then
                         sb.Append("<set color='#2E86C1' name='" & Month & "'  value='" & Rejpercent & "' toolText='" & Rejpercent & "%' showName='0' link='j-LoadingRejectionReasonReport-RejectionT-" & sCatType & "-" & dr("remdate").ToString.Trim & "'  />")
                     End If
-                    Rejsum += Double.Parse(Rejpercent)
+                    Rejsum += Rejpercent
                     Rejcount += 1
                 Next
 
@@ -161,7 +161,7 @@ Partial Class Insurance_InsDashBoard
         If IsNothing(HttpContext.Current.Request("DoCode")) Then
             sBusType = ""
         Else
-            sBusType = HttpContext.Current.Request("DoCode").ToString()
+            sBusType = HttpContext.Current.Request("DoCode")
         End If
 
         Try
