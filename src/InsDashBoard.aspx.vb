@@ -167,7 +167,7 @@ Partial Public Class Insurance_InsDashBoard
     <WebMethod()> Public Shared Function LoadProcedureChart(ByVal paramData As Dictionary(Of String, String)) As String
         Dim db As New GenFunction
         Dim InsBLL As New Cylaza.Sysatro.CAS.Domain.InsuranceBLL
-        Dim Reimbursment_Request_Det As New DataTable
+        Dim Procedure_Req_All_Det As New DataTable
 
         Dim FromDate As Date
         Dim ToDate As Date
@@ -176,8 +176,8 @@ Partial Public Class Insurance_InsDashBoard
         Dim fromDateStr As String = paramData("fromDate")
         Dim toDateStr As String = paramData("toDate")
 
-        Dim DT_Reimbursment_Replied As New DataTable
-        Dim DT_Reimbursment_Pending As New DataTable
+        Dim Procedure_Req_Pend_Det As New DataTable
+        Dim Procedure_Req_Insprereq_Det As New DataTable
         Try
 
             If fromDateStr = "" Then
@@ -197,19 +197,19 @@ Partial Public Class Insurance_InsDashBoard
 
             ' This table, fetched with ALL and S, feeds the Sent (S), Completed (Y), External
             ' Query Asked (Q), External Query Replied (D) and External Query Submitted (W) bars.
-            Reimbursment_Request_Det = InsBLL.GetProcedureRequests(FromDate, ToDate, "ALL", "All", "", "", "", "", "S")
+            Procedure_Req_All_Det = InsBLL.GetProcedureRequests(FromDate, ToDate, "ALL", "All", "", "", "", "", "S")
             ' This table, fetched with PALL, feeds only the Pending (N) and Internal Query Asked
             ' (I) bars.
-            DT_Reimbursment_Replied = InsBLL.GetProcedureRequests(FromDate, ToDate, "PALL", "", "", "", "", "", "ALL")
+            Procedure_Req_Pend_Det = InsBLL.GetProcedureRequests(FromDate, ToDate, "PALL", "", "", "", "", "", "ALL")
             ' This table, fetched with Insprereq, feeds only the Internal Query Replied (E) bar.
             ' Changing any of these three calls changes only the bars drawn from that table.
-            DT_Reimbursment_Pending = InsBLL.GetProcedureRequests(FromDate, ToDate, "Insprereq", "", "", "", "", "", "ALL")
+            Procedure_Req_Insprereq_Det = InsBLL.GetProcedureRequests(FromDate, ToDate, "Insprereq", "", "", "", "", "", "ALL")
 
             strXML.Append("<graph xAxisName='From " & Format(FromDate, "dd/MMM/yyyy") & " To " & Format(ToDate, "dd/MMM/yyyy") & "' yAxisName='Count' labelDisplay='wrap'  baseFontSize='9'  >")
             ' DataTable.Select returns an empty array rather than Nothing when no row matches. For
             ' example, no row with INC_CLOSE N gives a length of zero, and the else branch writes
             ' an unlinked bar with value 0.
-            Dim res = DT_Reimbursment_Replied.Select("INC_CLOSE='N'")
+            Dim res = Procedure_Req_Pend_Det.Select("INC_CLOSE='N'")
             If Not IsNothing(res) Then
 
                 If res.Count > 0 Then
@@ -221,7 +221,7 @@ Partial Public Class Insurance_InsDashBoard
 
             'Sent
 
-            Dim res1 = Reimbursment_Request_Det.Select("INC_CLOSE='S'")
+            Dim res1 = Procedure_Req_All_Det.Select("INC_CLOSE='S'")
             If Not IsNothing(res1) Then
 
                 If res1.Count > 0 Then
@@ -233,7 +233,7 @@ Partial Public Class Insurance_InsDashBoard
 
             ' Completed counts rows with code Y. The trailing space after the closing tag is only
             ' whitespace between elements in the XML.
-            Dim res_app = Reimbursment_Request_Det.Select("INC_CLOSE='Y'")
+            Dim res_app = Procedure_Req_All_Det.Select("INC_CLOSE='Y'")
             If Not IsNothing(res_app) Then
                 If res_app.Count > 0 Then
                     strXML.Append("<set color='CD524D' name='Completed'  value='" & res_app.Count & "' toolText='Completed' showName='0' link='j-yourfunctionname2-completedpDashBoard'  /> ")
@@ -244,7 +244,7 @@ Partial Public Class Insurance_InsDashBoard
 
             ' This bar reads the PALL table, not the main request table, so Internal Query Asked
             ' rows are counted only when that query returns them.
-            Dim res_rej = DT_Reimbursment_Replied.Select("INC_CLOSE='I'")
+            Dim res_rej = Procedure_Req_Pend_Det.Select("INC_CLOSE='I'")
             If Not IsNothing(res_rej) Then
                 If res_rej.Count > 0 Then
                     strXML.Append("<set color='#BEF781' name='Int.QueryAsked'  value='" & res_rej.Count & "' toolText='Internal Query Asked' showName='0'  link='j-yourfunctionname4-InterQueryAskpDashBoard' />")
@@ -255,7 +255,7 @@ Partial Public Class Insurance_InsDashBoard
 
             ' Int Query Replied
 
-            Dim res_Query_Replied = DT_Reimbursment_Pending.Select("INC_CLOSE='E'")
+            Dim res_Query_Replied = Procedure_Req_Insprereq_Det.Select("INC_CLOSE='E'")
             ' The count comes from the Insprereq table fetched above. It is the only procedure bar
             ' drawn from that table.
             If Not IsNothing(res_Query_Replied) Then
@@ -267,7 +267,7 @@ Partial Public Class Insurance_InsDashBoard
             End If
 
             ' Ext Query Asked
-            Dim res_Query_Asked = Reimbursment_Request_Det.Select("INC_CLOSE='Q'")
+            Dim res_Query_Asked = Procedure_Req_All_Det.Select("INC_CLOSE='Q'")
             ' The three external-query bars (Q, D, W) all count rows in the main request table, in
             ' the same order as the surgery chart.
             If Not IsNothing(res_Query_Asked) Then
@@ -279,7 +279,7 @@ Partial Public Class Insurance_InsDashBoard
             End If
 
             'Ext Query Replied
-            Dim res_addInfo = Reimbursment_Request_Det.Select("INC_CLOSE='D'")
+            Dim res_addInfo = Procedure_Req_All_Det.Select("INC_CLOSE='D'")
             If Not IsNothing(res_addInfo) Then
                 If res_addInfo.Count > 0 Then
                     strXML.Append("<set color='FF4500' name='Ext.QueryReplied'  value='" & res_addInfo.Count & "' toolText='External Query Replied' showName='0'  link='j-yourfunctionname7-ExterQueryReppDashBoard' />")
@@ -289,7 +289,7 @@ Partial Public Class Insurance_InsDashBoard
             End If
 
             'Query Submitted
-            Dim res_querySub = Reimbursment_Request_Det.Select("INC_CLOSE='W'")
+            Dim res_querySub = Procedure_Req_All_Det.Select("INC_CLOSE='W'")
             If Not IsNothing(res_querySub) Then
                 If res_querySub.Count > 0 Then
                     ' The colour attribute is a hex value like those of the other bars.
@@ -346,7 +346,6 @@ Partial Public Class Insurance_InsDashBoard
                 Throw New Exception("From Date cannot be greater than To Date")
             End If
 
-            '' Newly Added for Surgery
             Surgery_Req_Pend_Det = InsBLL.GetSurgeryRequests("PAll", "", "", "", "", FromDate, ToDate, "", "")
             ' The PAll table, fetched just above, feeds the Pending (P), Internal Query Asked (I)
             ' and Internal Query Replied (E) bars. This All table feeds Sent, Approved, Rejected
