@@ -320,7 +320,7 @@ Partial Class Insurance_InsDashBoard
             Dim oper As String = ""
             Dim iRejcount As Integer = 0
             Dim iALLRejCount As Integer = 0
-            Dim billramnt As Integer
+            Dim billRowCount As Integer
             Dim rwok As DataRow
 
             ' Each iteration rebuilds dtAmt from scratch for a single bill, so counts never carry
@@ -334,9 +334,8 @@ Partial Class Insurance_InsDashBoard
                 If Not dtAmt Is Nothing Then
                     If (dtAmt.Rows.Count > 0) Then
 
-                        ' billramnt is the number of summary rows for this bill, not an amount;
-                        ' both classification tests compare counts against it.
-                        billramnt = dtAmt.Rows.Count
+                        ' Both classification tests compare counts against this bill's number of rows.
+                        billRowCount = dtAmt.Rows.Count
                         ' Both counters are reset per bill, because the If blocks below only
                         ' assign them when at least one row matches.
                         iRejcount = 0
@@ -362,10 +361,10 @@ Partial Class Insurance_InsDashBoard
                         ' have REJ=0 is fully paid. If only 1 has REJ=0 but all 3 have COPAY=0, it
                         ' is fully rejected. With 1 REJ=0 row and 2 COPAY=0 rows, it is partially
                         ' paid.
-                        If billramnt = iRejcount Then
+                        If billRowCount = iRejcount Then
                             oper = "fully paid"
                         Else
-                            If iALLRejCount = billramnt Then
+                            If iALLRejCount = billRowCount Then
                                 oper = "fully rejected"
                             Else
                                 oper = "partially paid"

@@ -227,7 +227,7 @@ Partial Class Insurance_InsDashBoard
                 Dim netamt As Object
                 Dim tamt As Object
                 Dim recount As Object
-                Dim receipt As Object
+                Dim claimCount As Object
 
                 If filecount > 0 Then
                     sbXML.Append("<set color='FF4500' name='Total Files'  value='" & filecount & "' toolText='Total Files' showName='0' link='j-LoadingRFiles-RFiles' />")
@@ -253,9 +253,9 @@ Partial Class Insurance_InsDashBoard
                 If recount > 0 Then
                     ' REC_COUNT is summed across the qualifying files to give the total number of
                     ' claims. For example, files carrying 12 and 8 records show 20.
-                    receipt = dtGetFilesDetails.Compute("SUM(REC_COUNT)", "FSTATUS='1'")
-                    If receipt > 0 Then
-                        sbXML.Append("<set color='FFDC00' name='No Of Claims'  value='" & receipt & "' toolText='No Of Claims' showName='0' link='j-LoadingRFiles-RFiles'/>")
+                    claimCount = dtGetFilesDetails.Compute("SUM(REC_COUNT)", "FSTATUS='1'")
+                    If claimCount > 0 Then
+                        sbXML.Append("<set color='FFDC00' name='No Of Claims'  value='" & claimCount & "' toolText='No Of Claims' showName='0' link='j-LoadingRFiles-RFiles'/>")
                     End If
                     sbXML.Append("</graph>")
                 Else
@@ -283,7 +283,7 @@ Partial Class Insurance_InsDashBoard
     Public Shared Function LoadEMRRejectionDetailsChart(ByVal paramData As Dictionary(Of String, String)) As String
         Dim genFun As New GenFunction()
         Dim objInsBll As New InsuranceBLL()
-        Dim dtEMRAcceptdetails As New DataTable()
+        Dim dtEMRRejectiondetails As New DataTable()
         Dim dtFromDate, dtToDate As DateTime
         Dim sbXML As New StringBuilder
         Dim drCode As String
@@ -325,7 +325,7 @@ Partial Class Insurance_InsDashBoard
             Else
                 linkFrom = "BIL"
             End If
-            dtEMRAcceptdetails = objInsBll.GetEMRRejctiondetail(dtFromDate, dtToDate, drCode, linkFrom)
+            dtEMRRejectiondetails = objInsBll.GetEMRRejctiondetail(dtFromDate, dtToDate, drCode, linkFrom)
             Dim cur As String
             cur = objInsBll.GetCurrencyNot()
             sbXML.Append("<graph  xAxisName='From " + Format(dtFromDate, "dd/MMM/yyyy") + " To " + Format(dtToDate, "dd/MMM/yyyy") + "' formatNumberScale='1'  yAxisName='Rejection'  showValues='0' labelDisplay='Rotate' slantLabels='1' baseFontSize='9'  >")
@@ -334,9 +334,9 @@ Partial Class Insurance_InsDashBoard
 
 
             ' The graph opening tag has already been appended above, so both branches close it.
-            If dtEMRAcceptdetails.Rows.Count > 0 Then
+            If dtEMRRejectiondetails.Rows.Count > 0 Then
 
-                For Each dr As DataRow In dtEMRAcceptdetails.Rows
+                For Each dr As DataRow In dtEMRRejectiondetails.Rows
                     ' Each row becomes a bar named by its trimmed denial code. The same code is
                     ' appended to the link so that the detail view can filter on it.
                     sbXML.Append("<set name='" + dr("denialcode").ToString().Trim() + "'  value='" & dr("RejectedAmt").ToString().Trim() & "' toolText='" + StrConv(dr("RejectedAmt"), VbStrConv.ProperCase) + "' showName='0' link='j-LoadingRejectionReasonReport-RejectionD-" + dr("denialcode").ToString().Trim() + "' />")
@@ -344,7 +344,7 @@ Partial Class Insurance_InsDashBoard
                 Next
                 ' The total covers only rows that have a denial code. For example, codes with 120
                 ' and 80 rejected give 200, and its link ends in "All" instead of a code.
-                val = dtEMRAcceptdetails.Compute("SUM(RejectedAmt)", "denialcode is not Null")
+                val = dtEMRRejectiondetails.Compute("SUM(RejectedAmt)", "denialcode is not Null")
                 sbXML.Append("<set name='Total'  value='" & val & "' toolText='" & StrConv(val, VbStrConv.ProperCase) & "' showName='0' link='j-LoadingRejectionReasonReport-RejectionD-" + "All" + "' />")
                 sbXML.Append("</graph>")
             Else
