@@ -25,7 +25,7 @@ Partial Class Insurance_InsDashBoard
         Dim dtPR As DataTable
         Dim fromDate, toDate As DateTime
         Dim objGenFunction As New GenFunction
-        Dim objCorp_BLL As New Cylaza.Sysatro.CAS.Domain.InsuranceBLL
+        Dim objInsBLL As New Cylaza.Sysatro.CAS.Domain.InsuranceBLL
         dtPR = New DataTable
         Dim sb As New Text.StringBuilder()
         Dim FromDateStr As String = ""
@@ -33,8 +33,8 @@ Partial Class Insurance_InsDashBoard
         ' "fromDate" or "toDate" key is not logged and the exception reaches the web method
         ' caller.
         FromDateStr = paramData.Item("fromDate")
-        Dim fromToDateStr As String = ""
-        fromToDateStr = paramData.Item("toDate")
+        Dim ToDateStr As String = ""
+        ToDateStr = paramData.Item("toDate")
         Try
             Dim pendingRows() As DataRow
             Dim SentRows() As DataRow
@@ -50,13 +50,13 @@ Partial Class Insurance_InsDashBoard
             If FromDateStr = "" Then
                 FromDateStr = Format(DateTime.Now, "dd/MM/yyyy")
             End If
-            If fromToDateStr = "" Then
-                fromToDateStr = Format(DateTime.Now, "dd/MM/yyyy")
+            If ToDateStr = "" Then
+                ToDateStr = Format(DateTime.Now, "dd/MM/yyyy")
             End If
             ' Both texts are parsed with the same dd/MM/yyyy pattern that the defaults above are
             ' formatted with, so a defaulted value always round-trips.
             objGenFunction.ConvertToDate(FromDateStr, fromDate, "dd/MM/yyyy")
-            objGenFunction.ConvertToDate(fromToDateStr, toDate, "dd/MM/yyyy")
+            objGenFunction.ConvertToDate(ToDateStr, toDate, "dd/MM/yyyy")
             ' This is thrown before anything is appended to sb, so the catch logs it and the
             ' method returns an empty string rather than a graph.
             If (fromDate > toDate) Then
@@ -64,7 +64,7 @@ Partial Class Insurance_InsDashBoard
             End If
             ' "PALL" and an empty string are passed through unchanged; the status split is done
             ' locally with the Select filters below rather than by separate fetches.
-            dtPR = objCorp_BLL.GetInsurancePreRequestList(fromDate, toDate, "PALL", "")
+            dtPR = objInsBLL.GetInsurancePreRequestList(fromDate, toDate, "PALL", "")
 
             If dtPR.Rows.Count > 0 Then
                 ' The x-axis caption shows the range with an abbreviated month name (dd/MMM/yyyy),
@@ -186,30 +186,30 @@ Partial Class Insurance_InsDashBoard
         Dim dtPR As DataTable
         Dim fromDate, toDate As DateTime
         Dim objGenFunction As New GenFunction
-        Dim objCorp_BLL As New Cylaza.Sysatro.CAS.Domain.InsuranceBLL
+        Dim objInsBLL As New Cylaza.Sysatro.CAS.Domain.InsuranceBLL
         dtPR = New DataTable
         Dim sb As New Text.StringBuilder()
         Dim FromDateStr As String = ""
         FromDateStr = paramData.Item("fromDate")
 
-        Dim fromToDateStr As String = ""
-        fromToDateStr = paramData.Item("toDate")
+        Dim ToDateStr As String = ""
+        ToDateStr = paramData.Item("toDate")
         Try
 
             If FromDateStr = "" Then
                 FromDateStr = Format(DateTime.Now, "dd/MM/yyyy")
             End If
-            If fromToDateStr = "" Then
-                fromToDateStr = Format(DateTime.Now, "dd/MM/yyyy")
+            If ToDateStr = "" Then
+                ToDateStr = Format(DateTime.Now, "dd/MM/yyyy")
             End If
             objGenFunction.ConvertToDate(FromDateStr, fromDate, "dd/MM/yyyy")
-            objGenFunction.ConvertToDate(fromToDateStr, toDate, "dd/MM/yyyy")
+            objGenFunction.ConvertToDate(ToDateStr, toDate, "dd/MM/yyyy")
             If (fromDate > toDate) Then
                 Throw New Exception("From Date cannot be greater than To Date")
             End If
             ' The returned table is expected to carry FIleName, NETAMT, REC_COUNT and FSTATUS
             ' columns, because the Compute expressions below reference them by name.
-            dtPR = objCorp_BLL.GetUploadedFilesEcliam(fromDate, toDate)
+            dtPR = objInsBLL.GetUploadedFilesEcliam(fromDate, toDate)
 
             ' The opening tag is written before the row check, so both the data branch and the
             ' empty branch below close the same element.
@@ -279,7 +279,7 @@ Partial Class Insurance_InsDashBoard
         Dim dtFiles, FinalRejB, dtNewApp, dtAmt, dtRej As DataTable
         Dim fromDate, toDate As DateTime
         Dim objGenFunction As New GenFunction
-        Dim objCorp_BLL As New Cylaza.Sysatro.CAS.Domain.InsuranceBLL
+        Dim objInsBLL As New Cylaza.Sysatro.CAS.Domain.InsuranceBLL
         dtFiles = New DataTable
         dtNewApp = New DataTable
         dtAmt = New DataTable
@@ -287,8 +287,8 @@ Partial Class Insurance_InsDashBoard
         Dim sb As New Text.StringBuilder()
         Dim FromDateStr As String = ""
         FromDateStr = paramData.Item("fromDate")
-        Dim fromToDateStr As String = ""
-        fromToDateStr = paramData.Item("toDate")
+        Dim ToDateStr As String = ""
+        ToDateStr = paramData.Item("toDate")
         FinalRejB = New DataTable
         ' Holds one row per distinct bill, pairing the bill number with its computed status text.
         ' The Select filters further down count these rows by exact status string.
@@ -299,23 +299,23 @@ Partial Class Insurance_InsDashBoard
             If FromDateStr = "" Then
                 FromDateStr = Format(DateTime.Now, "dd/MM/yyyy")
             End If
-            If fromToDateStr = "" Then
-                fromToDateStr = Format(DateTime.Now, "dd/MM/yyyy")
+            If ToDateStr = "" Then
+                ToDateStr = Format(DateTime.Now, "dd/MM/yyyy")
             End If
             objGenFunction.ConvertToDate(FromDateStr, fromDate, "dd/MM/yyyy")
-            objGenFunction.ConvertToDate(fromToDateStr, toDate, "dd/MM/yyyy")
+            objGenFunction.ConvertToDate(ToDateStr, toDate, "dd/MM/yyyy")
 
             If (fromDate > toDate) Then
                 Throw New Exception("From Date cannot be greater than To Date")
             End If
             ' This table may hold several rows per BILLNO; each bill is judged across all of its
             ' rows.
-            dtNewApp = objCorp_BLL.GetEClaimBIllSummary(fromDate, toDate, "", "")
-            Dim ff As DataView = dtNewApp.DefaultView
+            dtNewApp = objInsBLL.GetEClaimBIllSummary(fromDate, toDate, "", "")
+            Dim dvBillSummary As DataView = dtNewApp.DefaultView
             ' ToTable with distinct set to True keeps one row per BILLNO value, and the lambda
             ' takes the first column of each row. The result is an array of unique bill numbers in
             ' order of first appearance.
-            Dim drData As Object() = ff.ToTable(True, "BILLNO").Rows.OfType(Of DataRow).Select(Function(l) l(0)).ToArray()
+            Dim drData As Object() = dvBillSummary.ToTable(True, "BILLNO").Rows.OfType(Of DataRow).Select(Function(l) l(0)).ToArray()
 
             Dim oper As String = ""
             Dim iRejcount As Integer = 0

@@ -22,7 +22,7 @@ Partial Class Insurance_InsDashBoard
         Dim objGenFun As New GenFunction
         Dim objBLL As New Cylaza.Sysatro.CAS.Domain.InsuranceBLL
         Dim sb As New StringBuilder()
-        Dim ndate As DateTime
+        Dim fromDate As DateTime
         Dim Todate As DateTime
 
         dtFromIni = New DataTable
@@ -55,9 +55,9 @@ Partial Class Insurance_InsDashBoard
                 sToDate = Format(System.DateTime.Now, "dd/MM/yyyy")
 
             End If
-            objGenFun.ConvertToDate(sFromDate, ndate, "dd/MM/yyyy")
+            objGenFun.ConvertToDate(sFromDate, fromDate, "dd/MM/yyyy")
             objGenFun.ConvertToDate(sToDate, Todate, "dd/MM/yyyy")
-            If ndate > Todate Then
+            If fromDate > Todate Then
                 Throw New System.Exception("From Date cannot be greater than To Date")
             End If
 
@@ -92,10 +92,10 @@ Partial Class Insurance_InsDashBoard
 
             If sCatType = "Initial" Then
 
-                dtFromIni = objBLL.GetInitialRejctionTrenddetail(ndate, Todate, sBusType, Typ, sCatType, sModule, sClinic, sCustomer, sDenialCode, sAmtType)
+                dtFromIni = objBLL.GetInitialRejctionTrenddetail(fromDate, Todate, sBusType, Typ, sCatType, sModule, sClinic, sCustomer, sDenialCode, sAmtType)
 
             ElseIf sCatType = "Final" Then
-                dtFromIni = objBLL.GetFinalRejctionTrenddetail(ndate, Todate, sBusType, Typ, sCatType, sModule, sClinic, sCustomer, sDenialCode, sAmtType)
+                dtFromIni = objBLL.GetFinalRejctionTrenddetail(fromDate, Todate, sBusType, Typ, sCatType, sModule, sClinic, sCustomer, sDenialCode, sAmtType)
             End If
             Dim RejAvg As String
             Dim CurryNot As String
@@ -107,7 +107,7 @@ Partial Class Insurance_InsDashBoard
 
 
 
-            sb.Append("<graph  xAxisName='From " & Format(ndate, "dd/MMM/yyyy") & " To " & Format(Todate, "dd/MMM/yyyy") & "' formatNumberScale='1' numberSuffix='%'  yAxisName='Rejection'  showValues='1' rotatevalues='0'  labelDisplay='Rotate' slantLabels='1' baseFontSize='9'  >")
+            sb.Append("<graph  xAxisName='From " & Format(fromDate, "dd/MMM/yyyy") & " To " & Format(Todate, "dd/MMM/yyyy") & "' formatNumberScale='1' numberSuffix='%'  yAxisName='Rejection'  showValues='1' rotatevalues='0'  labelDisplay='Rotate' slantLabels='1' baseFontSize='9'  >")
 
             If dtFromIni.Rows.Count > 0 Then
                 For Each dr As DataRow In dtFromIni.Rows

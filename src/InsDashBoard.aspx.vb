@@ -244,10 +244,10 @@ Partial Public Class Insurance_InsDashBoard
 
             ' This bar reads the PALL table, not the main request table, so Internal Query Asked
             ' rows are counted only when that query returns them.
-            Dim res_rej = Procedure_Req_Pend_Det.Select("INC_CLOSE='I'")
-            If Not IsNothing(res_rej) Then
-                If res_rej.Count > 0 Then
-                    strXML.Append("<set color='#BEF781' name='Int.QueryAsked'  value='" & res_rej.Count & "' toolText='Internal Query Asked' showName='0'  link='j-yourfunctionname4-InterQueryAskpDashBoard' />")
+            Dim res_IntQuery_Asked = Procedure_Req_Pend_Det.Select("INC_CLOSE='I'")
+            If Not IsNothing(res_IntQuery_Asked) Then
+                If res_IntQuery_Asked.Count > 0 Then
+                    strXML.Append("<set color='#BEF781' name='Int.QueryAsked'  value='" & res_IntQuery_Asked.Count & "' toolText='Internal Query Asked' showName='0'  link='j-yourfunctionname4-InterQueryAskpDashBoard' />")
                 Else
                     strXML.Append("<set color='#BEF781' name='Int.QueryAsked'  value='0' toolText='Internal Query Asked' showName='0'   />")
                 End If
