@@ -156,7 +156,6 @@ Partial Class Insurance_InsDashBoard
         Dim sBusType As String = ""
         Dim dictionary1 As Dictionary(Of String, String) = New Dictionary(Of String, String)
         Dim ntotal As Double = 0
-        Dim RowSl As Integer = 1
 
         If IsNothing(HttpContext.Current.Request("DoCode")) Then
             sBusType = ""
@@ -226,10 +225,6 @@ Partial Class Insurance_InsDashBoard
                         ntotal = ntotal + Double.Parse(dtClaimCount.Rows(i)(1))
 
 
-                        If RowSl >= dtClaimCount.Rows.Count Then
-                            Exit For
-                        End If
-                        RowSl = RowSl + 1
                     Next
                     sb.Append("<td align='right'><p >" & ntotal & "</p></td>")
 
